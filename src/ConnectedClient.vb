@@ -41,6 +41,9 @@ Public Class ConnectedClient
             mClient.NoDelay = True
             ' A stalled client makes a send fail after one second instead of blocking the caller.
             mClient.GetStream.WriteTimeout = 1000
+            ' The id and the handler are in place before the read thread can raise a first message.
+            mARCONid = "NEW_" & Format(Now, FrmServer.YEARTIMEMILLI)
+            AddHandler dataReceived, AddressOf mParentForm.messageReceived
             readThread = New Thread(AddressOf doRead)
             readThread.IsBackground = True
             readThread.SetApartmentState(ApartmentState.STA)
@@ -101,7 +104,7 @@ Public Class ConnectedClient
                                     ' length 10 gives 36.
                                     Dim lng As String = Mid(tmpBuffer, 19, 7)
                                     Dim ln1 As Double = Val(lng)
-                                    If Double.IsNaN(ln1) OrElse ln1 < 0 OrElse ln1 > 9999999 Then
+                                    If Not IsNumeric(lng) OrElse ln1 < 0 OrElse ln1 > 9999999 Then
                                         RaiseEvent dataReceived(Me, "::ERROR:: message length is wrong " & tmpBuffer)
                                         tmpBuffer = ""
                                     ElseIf Len(tmpBuffer) >= 25 + ln1 + 1 Then

@@ -60,7 +60,7 @@ Module Encryption
                             iCHR = iCHR + 255
                         End If
 
-                        NewStr = NewStr & Chr$(iCHR)
+                        NewStr = NewStr & Chr(iCHR)
                         incKEY = incKEY + 1
                         If incKEY > 74 Then incKEY = 1
 
@@ -131,21 +131,21 @@ Module Encryption
                 'and random padding characters between Chr$(1) and Chr$(255)
 
                 sSEEDi = Int(25 * Rnd() + 1)
-                sPadW = sPadW & Chr$(sSEEDi)
+                sPadW = sPadW & Chr(sSEEDi)
 
                 For iLOOP = 1 To sSEEDi
                     'Padding the Left Side of the Password
                     sSEED = Int(255 * Rnd() + 1)
-                    sPadL = sPadL & Chr$(sSEED)
+                    sPadL = sPadL & Chr(sSEED)
                 Next iLOOP
 
                 sSEEDi = Int(25 * Rnd() + 1)
-                sPadW = sPadW & Chr$(sSEEDi)
+                sPadW = sPadW & Chr(sSEEDi)
 
                 For iLOOP = 1 To sSEEDi
                     'Padding the Right Side of the Password
                     sSEED = Int(255 * Rnd() + 1)
-                    sPadR = sPadR & Chr$(sSEED)
+                    sPadR = sPadR & Chr(sSEED)
                 Next iLOOP
 
                 StrToEncrypt = sPadL & StrToEncrypt & sPadR & sPadW

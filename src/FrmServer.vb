@@ -5,7 +5,7 @@ Public Class FrmServer
     Dim NewPolling As Boolean = False
     Private recycled As Integer = 0
     Private Const VERSION As String = "20140915.1011"
-    Private Const YEARTIMEMILLI As String = "yyyyMMddHHmmssfff"
+    Friend Const YEARTIMEMILLI As String = "yyyyMMddHHmmssfff"
     Private Const YEARTIMEMILLISPLIT As String = "yyyyMMddHHmmss/fff"
     Private Const YEARTIME As String = "yyyyMMddHHmmss"
     Private ConnectionIsClosed As Boolean = False
@@ -216,7 +216,7 @@ Public Class FrmServer
         MakeMessage = strMessage
     End Function
 
-    Private Sub messageReceived(sender As ConnectedClient, msg As String)
+    Friend Sub messageReceived(sender As ConnectedClient, msg As String)
         If InStr(msg, "::ERROR:: buffer start is wrong", CompareMethod.Binary) = 1 Then
             Exit Sub
         End If
@@ -312,10 +312,8 @@ Public Class FrmServer
                     AddToLog2("LISTENER Incomming client accept", "")
                     Dim newClient = New ConnectedClient(c, Me)
                     AddToLog2("LISTENER Incomming connect", "")
-                    AddHandler newClient.dataReceived, AddressOf messageReceived
                     AddToLog2("LISTENER Incomming receive mode", "")
                     clients.Add(newClient)
-                    clients(clients.Count - 1).ARCONid = "NEW_" & Format(Now, YEARTIMEMILLI)
                     AddToLog2("LISTENER Incomming new", "")
                 Catch ex As Exception
                     AddToLog2("::ERROR:: connection " & ex.ToString, "")
