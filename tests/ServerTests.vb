@@ -74,7 +74,7 @@ Public Class ServerTests
         OnUi(Sub() main.listConnections.SelectedIndex = main.listConnections.Items.IndexOf("EX:GONE4"))
         Assert.False(OnUi(Function() main.btUploadData.Visible))
 
-        Dim recycled = Function() CInt(OnUi(Function() serverWindow.lblCountClients.Text).Split(" "c)(2))
+        Dim recycled = Function() CInt(Text.RegularExpressions.Regex.Match(OnUi(Function() serverWindow.lblCountClients.Text), "(\d+) recycled$").Groups(1).Value)
         Dim before = recycled()
         Using arwell As New Device
             arwell.Hello("GONE4")

@@ -16,8 +16,11 @@ Module TheProgram
                 ui.SetApartmentState(ApartmentState.STA)
                 ui.IsBackground = True
                 ui.Start()
-                Assert.True(WaitUntil(Function() Application.OpenForms.OfType(Of Dallevio.frmMain).Any(Function(f) f.Visible)))
+                Assert.True(WaitUntil(Function() Application.OpenForms.OfType(Of Dallevio.frmMain).Any(Function(f) f.Visible AndAlso f.IsHandleCreated)))
                 started = Application.OpenForms.OfType(Of Dallevio.frmMain).First()
+                ' frmMain_Load has run once it has hidden the server window again.
+                Dim loaded = Function() Not Dallevio.My.MyProject.Forms.FrmServer.Visible AndAlso Dallevio.My.MyProject.Forms.FrmServer.TimerLogbook.Enabled
+                Assert.True(WaitUntil(Function() started.Invoke(loaded)))
             End If
             Return started
         End SyncLock
@@ -58,9 +61,14 @@ End Module
 Class Device
     Implements IDisposable
 
-    Private ReadOnly client As New Net.Sockets.TcpClient("127.0.0.1", 8001)
+    Private ReadOnly client As Net.Sockets.TcpClient
     Private buffer As String = ""
     Public Closed As Boolean = False
+
+    Sub New()
+        MainWindow()
+        client = New Net.Sockets.TcpClient("127.0.0.1", 8001)
+    End Sub
 
     Shared Function Frame(body As String) As String
         Return "{" & Now.ToString("yyyyMMddHHmmssfff") & body.Length.ToString("0000000") & body & "}"
