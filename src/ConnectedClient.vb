@@ -77,6 +77,9 @@ Public Class ConnectedClient
         Dim bytesRead As Integer
         Dim recvd As Boolean = False
         Dim tmpBuffer As String = ""
+        ' Keeps the bytes of a character that is split over two reads until the rest arrives.
+        Dim utf8 As Decoder = Encoding.UTF8.GetDecoder()
+        Dim chars(0 To 32000) As Char
 
 
         Do
@@ -90,11 +93,12 @@ Public Class ConnectedClient
                     bytesRead = mClient.GetStream.Read(bytes, 0, 32000)
                     If bytesRead > 0 Then
                         recvd = True
-                        Dim tmpMsg = Encoding.UTF8.GetString(bytes, 0, bytesRead)
+                        Dim tmpMsg = New String(chars, 0, utf8.GetChars(bytes, 0, bytesRead, chars, 0))
                         If tmpMsg.Length > 0 Then
                             tmpBuffer = tmpBuffer + tmpMsg
                         End If
-                        If Len(tmpBuffer) > 0 Then
+                        ' Each whole message in the buffer is raised in turn.
+                        Do While Len(tmpBuffer) > 0
                             If InStr(tmpBuffer, "{") = 1 Then
                                 ' Under 25 characters the header is incomplete, so the buffer is
                                 ' kept until more data arrives.
@@ -114,14 +118,18 @@ Public Class ConnectedClient
                                         ' position 37.
                                         tmpBuffer = Mid(tmpBuffer, CInt(25 + ln1 + 1 + 1), CInt(Len(tmpBuffer) - 1 - 17 - 7 - ln1 - 1))
                                         RaiseEvent dataReceived(Me, fullMsg)
+                                    Else
+                                        Exit Do
                                     End If
+                                Else
+                                    Exit Do
                                 End If
                             Else
                                 RaiseEvent dataReceived(Me, "::ERROR:: buffer start is wrong " & tmpBuffer)
                                 tmpBuffer = ""
                             End If
 
-                        End If
+                        Loop
                     End If
                 Catch ex As Exception
                     ' The buffer is cleared, so any partly received message is dropped.

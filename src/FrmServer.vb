@@ -69,7 +69,9 @@ Public Class FrmServer
                 If logNumber > 50000 Then
                     logNumber = 0
                 End If
-                LogBook.Add(StrLogElement)
+                SyncLock LogBook
+                    LogBook.Add(StrLogElement)
+                End SyncLock
             End If
         End If
     End Sub
@@ -85,7 +87,10 @@ Public Class FrmServer
                     If LogBook(0) IsNot Nothing Then
                         AddToLog(LogBook(0))
                     End If
-                    LogBook.RemoveAt(0)
+                    ' Other threads add to the log while this one removes from it.
+                    SyncLock LogBook
+                        LogBook.RemoveAt(0)
+                    End SyncLock
                 Else
                     Exit While
                 End If
@@ -151,7 +156,7 @@ Public Class FrmServer
             For Each c As ConnectedClient In clients
                 If InStr(c.ARCONid, "RECYCL", CompareMethod.Binary) = 1 Or InStr(c.ARCONid, "DOUBLE", CompareMethod.Binary) = 1 Then
                     Try
-                        Dim OldARCONid As String = Mid(c.ARCONid, 8, Len(c.ARCONid) - 7)
+                        Dim OldARCONid As String = Mid(c.ARCONid, 8)
                         c.Closing()
                         c.ARCONid = "EX:" & OldARCONid
                     Catch ex As Exception
@@ -233,7 +238,7 @@ Public Class FrmServer
                     Dim LenMessage As Integer = Val(Mid(strToAnalyse, 19, 7))
                     If LenMessage > 0 Then
                         Dim StrToAnalyse2 As String = Mid(strToAnalyse, 26, LenMessage)
-                        strToAnalyse = Mid(strToAnalyse, 1 + 17 + 7 + LenMessage + 1, Len(strToAnalyse) - 1 - 17 - 7 - LenMessage - 1)
+                        strToAnalyse = Mid(strToAnalyse, 1 + 17 + 7 + LenMessage + 1 + 1, Len(strToAnalyse) - 1 - 17 - 7 - LenMessage - 1)
                         AddToLog2("Rest buffer = " & strToAnalyse, sender.ARCONid)
                         Dim SepPos As Integer = InStr(StrToAnalyse2, ":", CompareMethod.Binary)
                         If SepPos > 1 Then
@@ -291,6 +296,8 @@ Public Class FrmServer
                         Else
                             AddToLog2("::ERROR:: no separator found", sender.ARCONid)
                         End If
+                    Else
+                        Exit While
                     End If
                 Else
                     Exit While
@@ -304,7 +311,7 @@ Public Class FrmServer
     Private Sub BackgroundWorker_Listen_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker_Listen.DoWork
         Dim Debut As String = ""
         Dim Fin As String = ""
-        While True
+        While Not BackgroundWorker_Listen.CancellationPending
             Debut = Format(Now, YEARTIMEMILLI)
             If ConnectionIsClosed = False Then
                 Try
@@ -313,7 +320,8 @@ Public Class FrmServer
                     Dim newClient = New ConnectedClient(c, Me)
                     AddToLog2("LISTENER Incomming connect", "")
                     AddToLog2("LISTENER Incomming receive mode", "")
-                    clients.Add(newClient)
+                    ' The list is added to on the UI thread, where the timers go through it.
+                    Me.Invoke(Sub() clients.Add(newClient))
                     AddToLog2("LISTENER Incomming new", "")
                 Catch ex As Exception
                     AddToLog2("::ERROR:: connection " & ex.ToString, "")
@@ -357,7 +365,7 @@ Public Class FrmServer
                 End If
                 Dim IndexFound As Integer = -1
                 Dim ConnectionCounterFound As Integer = 1000
-                If InStr(1, MessagesAlreadySearched, "#" & MessagesList_ToArcon(index).ARCONid, CompareMethod.Binary) = 0 Then
+                If InStr(1, MessagesAlreadySearched & "#", "#" & MessagesList_ToArcon(index).ARCONid & "#", CompareMethod.Binary) = 0 Then
                     For i As Integer = 0 To clients.Count - 1
                         AddToLog2(">>>compare " & index & " " & MessagesList_ToArcon(index).ARCONid & " with " & clients(i).ARCONid, MessagesList_ToArcon(index).ARCONid)
                         If clients(i).ARCONid = MessagesList_ToArcon(index).ARCONid Then
@@ -425,6 +433,7 @@ Public Class FrmServer
         a.message = msg
         a.MaxResendTime = Format(DateAdd(DateInterval.Second, MaxResendInSecondes, Now), YEARTIMEMILLI)
         MessagesList_ToArcon.Add(a)
+        SendMessageToARCON = True
     End Function
 
     Private Sub btClose_Click(sender As Object, e As EventArgs) Handles btClose.Click

@@ -51,6 +51,12 @@ Public Class ServerTests
             arwell.Send("P:ERR3,x")
             Assert.StartsWith("OK:", Device.Body(arwell.Receive()))
 
+            arwell.Write("{" & Now.ToString("yyyyMMddHHmmssfff") & "0000000}")
+            Assert.Null(arwell.Receive(500))
+            arwell.Write(Device.Frame("P:ERR3,one") & Device.Frame("P:ERR3,two"))
+            Assert.StartsWith("OK:", Device.Body(arwell.Receive()))
+            Assert.StartsWith("OK:", Device.Body(arwell.Receive()))
+
             Dim whole = Device.Frame("P:ERR3,split")
             arwell.Write(whole.Substring(0, 10))
             Thread.Sleep(300)
