@@ -14,8 +14,8 @@ Public Class frmMain
 
     Public Sub SaveToFile()
         Dim cntR As Integer
-        Dim skinstring As String
-        Dim DocString As String
+        Dim DoctorString As String
+        Dim SkinString As String
 
         ' Writing stays True after an export and is reset only by a new upload request, so each
         ' request writes the file at most once.
@@ -34,49 +34,49 @@ Public Class frmMain
             ' Each result needs at least six semicolon-separated fields (indices 0 to 5); a
             ' shorter entry raises an exception and stops the export.
             StrElements = Split(listResults.Items(cntR), ";")
-            Dim LevensmiddelString As String = ""
+            Dim LastDateString As String = ""
             If StrElements(4) <> "" Then
                 ' Field 4 must hold 14 digits; "12345678901234" becomes "1234-56-78 90:12:34". An
                 ' empty field leaves the column blank.
-                LevensmiddelString = Mid$(StrElements(4), 1, 4) & "-" & Mid$(StrElements(4), 5, 2) & "-" & Mid$(StrElements(4), 7, 2) & " " & Mid$(StrElements(4), 9, 2) & ":" & Mid$(StrElements(4), 11, 2) & ":" & Mid$(StrElements(4), 13, 2)
+                LastDateString = Mid$(StrElements(4), 1, 4) & "-" & Mid$(StrElements(4), 5, 2) & "-" & Mid$(StrElements(4), 7, 2) & " " & Mid$(StrElements(4), 9, 2) & ":" & Mid$(StrElements(4), 11, 2) & ":" & Mid$(StrElements(4), 13, 2)
             End If
             ' Entries of type "ARDEA" are neither shown nor written.
             If StrElements(1) <> "ARDEA" Then
 
-                skinstring = "no paper"
+                DoctorString = "no paper"
                 ' Field 2 fills the doctor column; any code other than DOC1 to DOC4 gives "no
                 ' paper".
                 Select Case StrElements(2)
                     Case "DOC1"
-                        skinstring = "skintype 1"
+                        DoctorString = "skintype 1"
                     Case "DOC2"
-                        skinstring = "skintype 2"
+                        DoctorString = "skintype 2"
                     Case "DOC3"
-                        skinstring = "skintype 3"
+                        DoctorString = "skintype 3"
                     Case "DOC4"
-                        skinstring = "skintype 4"
+                        DoctorString = "skintype 4"
                 End Select
 
-                DocString = "skintype 1"
+                SkinString = "skintype 1"
                 ' Field 3 fills the skintype column; an unknown code falls back to "skintype 1".
                 Select Case StrElements(3)
                     Case "SKIN1"
-                        DocString = "skintype 1"
+                        SkinString = "skintype 1"
                     Case "SKIN2"
-                        DocString = "skintype 2"
+                        SkinString = "skintype 2"
                     Case "SKIN3"
-                        DocString = "skintype 3"
+                        SkinString = "skintype 3"
                     Case "SKIN4"
-                        DocString = "skintype 4"
+                        SkinString = "skintype 4"
                 End Select
-                Dim StringToLogbook As String
-                StringToLogbook = StrElements(0) & "," & StrElements(1) & "," & skinstring & "," & DocString & "," & LevensmiddelString & "," & StrElements(5)
-                listFile.Items.Add(StringToLogbook)
+                Dim StringToFile As String
+                StringToFile = StrElements(0) & "," & StrElements(1) & "," & DoctorString & "," & SkinString & "," & LastDateString & "," & StrElements(5)
+                listFile.Items.Add(StringToFile)
                 listFile.SelectedIndex = listFile.Items.Count - 1
                 ' The loop runs on the UI thread, so this repaint lets staff see each row as it is
                 ' added.
                 Me.Refresh()
-                FileWriter.WriteLine(StringToLogbook)
+                FileWriter.WriteLine(StringToFile)
             End If
         Next
         lblDone.Visible = True
@@ -149,11 +149,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub TimerNext_Tick(sender As Object, e As EventArgs)
-
-    End Sub
-
-    Private Sub TimerNext_Tick_1(sender As Object, e As EventArgs) Handles TimerNext.Tick
+    Private Sub TimerNext_Tick(sender As Object, e As EventArgs) Handles TimerNext.Tick
         If Parameters.sendNextData <> "" Then
             FrmServer.SendMessageToARCON(Parameters.sendNextData, "SUNGETDATA:", 1000)
             ' Cleared after sending so each queued request goes out only once.
