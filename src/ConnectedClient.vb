@@ -106,17 +106,17 @@ Public Class ConnectedClient
                                     ' Characters 19 to 25 hold the body length. A whole message is
                                     ' 25 header characters, the body and one closing character:
                                     ' length 10 gives 36.
-                                    Dim lng As String = Mid(tmpBuffer, 19, 7)
-                                    Dim ln1 As Double = Val(lng)
-                                    If Not IsNumeric(lng) OrElse ln1 < 0 OrElse ln1 > 9999999 Then
+                                    Dim lengthText As String = Mid(tmpBuffer, 19, 7)
+                                    Dim bodyLength As Double = Val(lengthText)
+                                    If Not IsNumeric(lengthText) OrElse bodyLength < 0 OrElse bodyLength > 9999999 Then
                                         RaiseEvent dataReceived(Me, "::ERROR:: message length is wrong " & tmpBuffer)
                                         tmpBuffer = ""
-                                    ElseIf Len(tmpBuffer) >= 25 + ln1 + 1 Then
-                                        Dim fullMsg As String = Mid(tmpBuffer, 1, CInt(25 + ln1 + 1))
+                                    ElseIf Len(tmpBuffer) >= 25 + bodyLength + 1 Then
+                                        Dim fullMsg As String = Mid(tmpBuffer, 1, CInt(25 + bodyLength + 1))
                                         ' The rest of the buffer after the whole message. With 40
                                         ' buffered and length 10, it keeps 4 characters from
                                         ' position 37.
-                                        tmpBuffer = Mid(tmpBuffer, CInt(25 + ln1 + 1 + 1), CInt(Len(tmpBuffer) - 1 - 17 - 7 - ln1 - 1))
+                                        tmpBuffer = Mid(tmpBuffer, CInt(25 + bodyLength + 1 + 1), CInt(Len(tmpBuffer) - 1 - 17 - 7 - bodyLength - 1))
                                         RaiseEvent dataReceived(Me, fullMsg)
                                     Else
                                         Exit Do

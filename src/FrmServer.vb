@@ -206,11 +206,10 @@ Public Class FrmServer
         End If
     End Function
     Private Function makeLength7(L As String) As String
-        Dim LL As String = L
-        While Len(LL) < 7
-            LL = "0" & LL
+        While Len(L) < 7
+            L = "0" & L
         End While
-        makeLength7 = LL
+        makeLength7 = L
     End Function
     Private Function MakeMessage(message As String) As String
         Dim strMessage As String = "{"
@@ -428,11 +427,11 @@ Public Class FrmServer
     End Function
 
     Public Function SendMessageToARCON(ARCONid As String, msg As String, MaxResendInSecondes As Integer) As Boolean
-        Dim a As New MessagesClass
-        a.ARCONid = ARCONid
-        a.message = msg
-        a.MaxResendTime = Format(DateAdd(DateInterval.Second, MaxResendInSecondes, Now), YEARTIMEMILLI)
-        MessagesList_ToArcon.Add(a)
+        Dim QueuedMessage As New MessagesClass
+        QueuedMessage.ARCONid = ARCONid
+        QueuedMessage.message = msg
+        QueuedMessage.MaxResendTime = Format(DateAdd(DateInterval.Second, MaxResendInSecondes, Now), YEARTIMEMILLI)
+        MessagesList_ToArcon.Add(QueuedMessage)
         SendMessageToARCON = True
     End Function
 
