@@ -3,7 +3,7 @@ Imports System.Text.RegularExpressions
 Public Class ServerTests
 
     <Fact>
-    Public Sub Job1_StartShowsMainWindowAndServerListensOn8001()
+    Public Sub StartShowsMainWindowAndServerListensOn8001()
         Dim main = MainWindow()
         Assert.Equal("Connected Arwells", OnUi(Function() main.lblList.Text))
         Dim serverWindow = Server()
@@ -15,7 +15,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub Job2_HelloAndPollAreAnsweredAndTheDeviceIsListed()
+    Public Sub HelloAndPollAreAnsweredAndTheDeviceIsListed()
         Dim serverWindow = Server()
         Using arwell As New Device
             Dim hello = Device.Frame("H:HELLO2,v1")
@@ -35,7 +35,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ProtocolErrorsAreAnsweredOrDroppedAndTheConnectionGoesOn()
+    Public Sub ProtocolErrorsAreAnsweredOrDroppedAndTheConnectionGoesOn()
         Using arwell As New Device
             arwell.Hello("ERR3")
             arwell.Send("WHAT:1")
@@ -68,7 +68,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub Job4_SilentDeviceIsClosedAndItsEntryGoesWhenItComesBack()
+    Public Sub SilentDeviceIsClosedAndItsEntryGoesWhenItComesBack()
         Dim main = MainWindow()
         Dim serverWindow = Server()
         Using arwell As New Device
@@ -90,7 +90,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub Job7_QueuedMessageGoesToTheFreshestConnectionOrIsDropped()
+    Public Sub QueuedMessageGoesToTheFreshestConnectionOrIsDropped()
         Dim serverWindow = Server()
         Using older As New Device, newer As New Device
             older.Hello("QUEUE7")
@@ -110,7 +110,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub Job8_ServerWindowLogsClearsAndHides()
+    Public Sub ServerWindowLogsClearsAndHides()
         Dim serverWindow = Server()
         OnUi(Sub()
                  serverWindow.Show()

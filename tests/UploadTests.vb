@@ -4,7 +4,7 @@ Public Class UploadTests
     Private Const Header As String = "cardnumber,type,doctor,skintype,last date,half or full"
 
     <Fact>
-    Public Sub Job5_UploadWritesTheDeviceRecordsToDumpData()
+    Public Sub UploadWritesTheDeviceRecordsToDumpData()
         Dim main = MainWindow()
         File.Delete(DumpFile)
         Using arwell As New Device
@@ -30,7 +30,7 @@ Public Class UploadTests
     End Sub
 
     <Fact>
-    Public Sub Job6_ExportMapsCodesAndDatesAndWritesOncePerRequest()
+    Public Sub ExportMapsCodesAndDatesAndWritesOncePerRequest()
         Dim lines = OnUi(Function()
                              Using form As New Dallevio.frmMain
                                  For Each record In {"1;USER;DOC1;SKIN1;20200102030405;full", "2;USER;DOC3;SKIN2;;half",
@@ -53,7 +53,7 @@ Public Class UploadTests
     End Sub
 
     <Fact>
-    Public Sub Job9_ArdeaPasswordsRoundTrip()
+    Public Sub ArdeaPasswordsRoundTrip()
         For Each key In {1, 40, 74}
             Dim secret = Dallevio.Encryption.Encryption("Pass word 9!", key, "ARDEA")
             Assert.NotEqual("Pass word 9!", secret)
